@@ -1033,6 +1033,16 @@ End Function
         Desbloquear
     End Enum
 
+    ''' <summary>
+    ''' Codes that LanzarExcepcion turns into a message.
+    ''' </summary>
+    Public Enum CodigoDeExcepcion
+        A3NomSinDefinir
+        A3NomNoExiste
+        NoSePuedeLeerTPARAGEN
+        FormatoCodigoTrabajadorNoEsValido
+    End Enum
+
 #End Region
 
 #Region "Estructuras"
