@@ -161,7 +161,7 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("PNTRATAEMPRESA")
             PNTRATAEMPRESA(accion, bloqueo, strEmpresa, Datos, retorno)
-            GrabarLog(String.Format("Resultado PNTRATAEMPRESA: {0}", retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado PNTRATAEMPRESA: {0}", New String(retorno.A3Retorno2)))
             ' The two-character result is returned untrimmed, unlike the 50-character results
             ' elsewhere.
             Return New String(retorno.A3Retorno2)
@@ -196,7 +196,7 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("PNTRATACENTRO")
             PNTRATACENTRO(accion, bloqueo, strEmpresa, strCentro, Datos, retorno)
-            GrabarLog(String.Format("Resultado PNTRATACENTRO: {0}", retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado PNTRATACENTRO: {0}", New String(retorno.A3Retorno2)))
             Centro = strCentro
             Return New String(retorno.A3Retorno2)
         Else
@@ -238,7 +238,7 @@ Public Class Nomina
             ' or "ABC", is rejected before the native call. A Nothing code fails on ToUpper with a
             ' NullReferenceException.
             If IsNumeric(Trabajador) Then
-                strTrabajador = Format(Trabajador, "000000")
+                strTrabajador = Format(Val(Trabajador), "000000")
             Else
                 strTrabajador = Trabajador.ToUpper
             End If
@@ -247,7 +247,7 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("PNTRATATRABAJADOR")
             PNTRATATRABAJADOR(accion, bloqueo, strEmpresa, strCentro, strTrabajador, Datos, retorno)
-            GrabarLog(String.Format("Resultado PNTRATATRABAJADOR {0}: {1}", strTrabajador, retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado PNTRATATRABAJADOR {0}: {1}", strTrabajador, New String(retorno.A3Retorno2)))
             ' A "9D" result is reported to callers as "OK"; every other code passes through
             ' unchanged.
             If retorno.A3Retorno2 = "9D" Then retorno.A3Retorno2 = "OK"
@@ -288,7 +288,7 @@ Public Class Nomina
 
             ' Same six-character normalisation and length check as TratarTrabajador.
             If IsNumeric(Trabajador) Then
-                strTrabajador = Format(Trabajador, "000000")
+                strTrabajador = Format(Val(Trabajador), "000000")
             Else
                 strTrabajador = Trabajador.ToUpper
             End If
@@ -299,7 +299,7 @@ Public Class Nomina
             ' PNTRATATRABAJADOX takes DatosTrabajadorX, which is DatosTrabajador plus one trailing
             ' character.
             PNTRATATRABAJADOX(accion, bloqueo, strEmpresa, strCentro, strTrabajador, Datos, retorno)
-            GrabarLog(String.Format("Resultado PNTRATATRABAJADORX {0}: {1}", strTrabajador, retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado PNTRATATRABAJADORX {0}: {1}", strTrabajador, New String(retorno.A3Retorno2)))
             ' As in TratarTrabajador, "9D" is reported as "OK".
             If retorno.A3Retorno2 = "9D" Then retorno.A3Retorno2 = "OK"
 
@@ -334,7 +334,7 @@ Public Class Nomina
             ' Same six-character normalisation and length check as TratarTrabajador. This call
             ' takes no action or lock letter.
             If IsNumeric(Trabajador) Then
-                strTrabajador = Format(Trabajador, "000000")
+                strTrabajador = Format(Val(Trabajador), "000000")
             Else
                 strTrabajador = Trabajador.ToUpper
             End If
@@ -347,7 +347,7 @@ Public Class Nomina
             Dim strFechaNacimiento As String = String.Format("{0:yyyyMMdd}", FechaInicio)
             Dim strFechaBaja As String = String.Format("{0:yyyyMMdd}", FechaFin)
             PNVIDALABORAL(strEmpresa, strTrabajador, strFechaNacimiento, strFechaBaja, Datos, retorno)
-            GrabarLog(String.Format("Resultado PNVIDALABORAL {0}: {1}", strTrabajador, retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado PNVIDALABORAL {0}: {1}", strTrabajador, New String(retorno.A3Retorno2)))
             If retorno.A3Retorno2 = "9D" Then retorno.A3Retorno2 = "OK"
 
             Trabajador = strTrabajador
@@ -376,7 +376,7 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("NOBTENERPUESTOTRABAJO")
             NOBTENERPUESTOTRABAJO(strEmpresa, accion, Datos, retorno)
-            GrabarLog(String.Format("Resultado NOBTENERPUESTOTRABAJO :{0}", retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado NOBTENERPUESTOTRABAJO :{0}", New String(retorno.A3Retorno2)))
             Return New String(retorno.A3Retorno2)
         Else
             Throw New Exception(_ProtectionMessage)
@@ -397,7 +397,7 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("NOBTENERCATEGORIAPROFESIONAL")
             NOBTENERCATEGORIAPROFESIONAL(accion, Datos, retorno)
-            GrabarLog(String.Format("Resultado NOBTENERCATEGORIAPROFESIONAL :{0}", retorno.A3Retorno2))
+            GrabarLog(String.Format("Resultado NOBTENERCATEGORIAPROFESIONAL :{0}", New String(retorno.A3Retorno2)))
             Return New String(retorno.A3Retorno2)
         Else
             Throw New Exception(_ProtectionMessage)

@@ -26,4 +26,48 @@ Public Class ConectarTests
                      Assert.Throws(Of Exception)(Function() New Nomina().Conectar(camino)).Message)
     End Sub
 
+    <Fact>
+    Public Sub ElCaminoDeTablasSaleDeTPARAGENSoDeTPARAGEN()
+        Dim camino As String = Instalacion.Copiar()
+        Dim caminoTablas As FieldInfo = GetType(Nomina).GetField("_caminoTablas", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim nomina As Nomina = Instalacion.Conectada(camino)
+        Assert.Equal(camino & "TABLAS", caminoTablas.GetValue(nomina))
+        File.WriteAllText(camino & "TPARAGENS.DAT", "    OTRAS")
+        nomina = Instalacion.Conectada(camino)
+        Assert.Equal(camino & "OTRAS", caminoTablas.GetValue(nomina))
+        File.WriteAllText(camino & "TPARAGENS.DAT", Space(44))
+        nomina = Instalacion.Conectada(camino)
+        Assert.Equal(camino, caminoTablas.GetValue(nomina))
+    End Sub
+
+    <Fact>
+    Public Sub ConectarSinTPARAGENNiA3ENVVARS()
+        Dim camino As String = Instalacion.Copiar()
+        File.Delete(camino & "A3ENVVARS.DLL")
+        Assert.Equal("No se a podido cargar configuración componentes", New Nomina().Conectar(camino))
+        File.Delete(camino & "TPARAGEN.DAT")
+        Assert.Equal("No se ha podido leer el fichero TPARAGEN.DAT",
+                     Assert.Throws(Of Exception)(Function() New Nomina().Conectar(camino)).Message)
+    End Sub
+
+    <Fact>
+    Public Sub DesconectarRechazaLasOperaciones()
+        Dim nomina As Nomina = Instalacion.Conectada(Instalacion.Copiar())
+        Dim datos As New DatosEmpresa
+        nomina.Desconectar()
+        Assert.Equal("El módulo de Enlace no está activado",
+                     Assert.Throws(Of Exception)(Function() nomina.TratarEmpresa(Operacion.Leer, 1, datos)).Message)
+    End Sub
+
+    <Fact>
+    Public Sub HayLogEscribeElLogConLosResultados()
+        Dim camino As String = Instalacion.Copiar()
+        File.WriteAllText(camino & "HayLog", "")
+        Environment.CurrentDirectory = camino
+        Dim nomina As Nomina = Instalacion.Conectada(camino)
+        Dim datos As New DatosEmpresa
+        nomina.TratarEmpresa(Operacion.Leer, 1, datos)
+        Assert.Contains("Resultado PNTRATAEMPRESA: OK", File.ReadAllText(camino & "ServiciosV5.log"))
+    End Sub
+
 End Class
