@@ -158,9 +158,11 @@ void NTRATAINCIDENCIA(char *empresa, char *accion, char *datos, char *retorno) {
     memcpy(linea, empresa, 5);
     copiar(linea + 5, datos, 48);
     linea[53] = '\n';
-    if ((f = fopen("INCIDENC.TXT", "a"))) {
-        fputs(linea, f);
-        fclose(f);
+    if (!(f = fopen("INCIDENC.TXT", "a"))) {
+        retorno50(retorno, "No se ha podido grabar la incidencia");
+        return;
     }
-    retorno50(retorno, f ? "OK" : "No se ha podido grabar la incidencia");
+    fputs(linea, f);
+    fclose(f);
+    retorno50(retorno, "OK");
 }
