@@ -527,7 +527,7 @@ Public Class Nomina
     ''' </summary>
     Private Sub EstablecerDirectorioEjecucion()
         GrabarLog("Establecer path ejecución")
-        If _caminoNomina Is String.Empty Then
+        If _caminoNomina = String.Empty Then
             LanzarExcepcion(CodigoDeExcepcion.A3NomSinDefinir)
         End If
         If Not System.IO.Directory.Exists(_caminoNomina) Then

@@ -5,6 +5,8 @@ Public Class ConectarTests
         Dim nomina As New Nomina()
         Assert.Equal("El camino de la aplicación A3Nom no se ha especificado",
                      Assert.Throws(Of Exception)(Function() nomina.Conectar("")).Message)
+        Assert.Equal("El camino de la aplicación A3Nom no se ha especificado",
+                     Assert.Throws(Of Exception)(Function() nomina.Conectar(String.Copy(""))).Message)
         Assert.Equal("El camino de la aplicación A3Nom especificado no existe",
                      Assert.Throws(Of Exception)(Function() nomina.Conectar("/no/existe/")).Message)
     End Sub
