@@ -463,7 +463,7 @@ Public Class Nomina
         If _validarMochila Then
             Dim tablaImputa As String = String.Empty
             Dim retorno As New Retorno50
-            retorno.A3Retorno = "OK"
+            retorno.A3Retorno = "OK".PadRight(cA3NOMEReturn)
             tablaImputa = Format(TablaImputacion, "00")
             GrabarLog("NOBTENERREG1TABLAIMPUTACION")
             NOBTENERREG1TABLAIMPUTACION(tablaImputa, DatosImputacion, retorno)
