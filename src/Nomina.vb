@@ -343,10 +343,9 @@ Public Class Nomina
             EstablecerDirectorioEjecucion()
             GrabarLog("PNVIDALABORAL")
             ' Both dates go out as eight-digit yyyyMMdd text, with any time part dropped.
-            ' strFechaNacimiento carries FechaInicio and strFechaBaja carries FechaFin.
-            Dim strFechaNacimiento As String = String.Format("{0:yyyyMMdd}", FechaInicio)
-            Dim strFechaBaja As String = String.Format("{0:yyyyMMdd}", FechaFin)
-            PNVIDALABORAL(strEmpresa, strTrabajador, strFechaNacimiento, strFechaBaja, Datos, retorno)
+            Dim strFechaInicio As String = String.Format("{0:yyyyMMdd}", FechaInicio)
+            Dim strFechaFin As String = String.Format("{0:yyyyMMdd}", FechaFin)
+            PNVIDALABORAL(strEmpresa, strTrabajador, strFechaInicio, strFechaFin, Datos, retorno)
             GrabarLog(String.Format("Resultado PNVIDALABORAL {0}: {1}", strTrabajador, New String(retorno.A3Retorno2)))
             If retorno.A3Retorno2 = "9D" Then retorno.A3Retorno2 = "OK"
 
