@@ -1305,14 +1305,13 @@ End Function
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)>
     Public Structure DatosImputacionNodo
         ''' <summary>
-        ''' Levels 2 and 3 reuse cA3AttributionCostLevel1. All three are 2, so the record is
-        ''' 2+2+2+4+30 = 40 bytes, and its levels add up to the same 10 as Reg2ImputClave.
+        ''' 2+2+2+4+30 = 40 bytes; its levels add up to the same 10 as Reg2ImputClave.
         ''' </summary>
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel1)>
         Dim Level1() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel1)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel2)>
         Dim Level2() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel1)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel3)>
         Dim Level3() As Char
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel4)>
         Dim Level4() As Char
