@@ -1251,9 +1251,7 @@ End Function
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)>
     Public Structure DatosIncidencia
         ''' <summary>
-        ''' 48 bytes. DiasL, HorasL and MinutosL borrow cA3AttributionCostLevel2 and Hospitalizacion
-        ''' borrows cA3NOMEmployeeSex only for their widths, 2 and 1, so changing those constants
-        ''' also changes this record.
+        ''' 48 bytes.
         ''' </summary>
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3NOMEmployeeInitialDate)>
         Dim FechaIncidencia() As Char
@@ -1267,13 +1265,13 @@ End Function
         Dim CodigoCpto() As Char
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=10)>
         Dim UniCpto() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel2)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=2)>
         Dim DiasL() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel2)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=2)>
         Dim HorasL() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3AttributionCostLevel2)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=2)>
         Dim MinutosL() As Char
-        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=cA3NOMEmployeeSex)>
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=1)>
         Dim Hospitalizacion() As Char
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=6)>
         Dim Porcentaje() As Char
