@@ -554,7 +554,6 @@ Public Class Nomina
             End If
             GrabarLog("Lectura de TPARAGEN.DAT")
             objTextReader = New IO.StreamReader(nomArchivo)
-            Dim caracteres(256) As Char
             _caminoTablas = objTextReader.ReadToEnd()
             _caminoTablas = _caminoTablas + Space(45)
             ' The file text is padded with 45 spaces so that Substring(4, 40) cannot run past the
